@@ -29,34 +29,6 @@ Public Class IniFile
   Private m_blnZip As Boolean
   Private m_blnIsValid As Boolean
 
-  ' Win32 Declares
-  Private Declare Ansi Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String,
-                                           ByVal lpKeyName As String,
-                                           ByVal lpDefault As String,
-                                           ByVal lpReturnedString As StringBuilder,
-                                           ByVal nSize As Integer,
-                                           ByVal lpFileName As String) As Integer
-
-  Private Declare Ansi Function WritePrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String,
-                                             ByVal lpKeyName As String,
-                                             ByVal lpString As String,
-                                             ByVal lpFileName As String) As Integer
-
-  Private Declare Ansi Function GetPrivateProfileInt Lib "kernel32.dll" Alias "GetPrivateProfileIntA" (ByVal lpApplicationName As String,
-                                        ByVal lpKeyName As String,
-                                        ByVal nDefault As Integer,
-                                        ByVal lpFileName As String) As Integer
-
-  ''' <summary>
-  ''' Same Win32 entry point as WritePrivateProfileString, but declared with Integer parameters so
-  ''' that null section, key and value can be passed. That call form flushes the cached profile data
-  ''' for the file.
-  ''' </summary>
-  Private Declare Ansi Function FlushPrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As Integer,
-                                             ByVal lpKeyName As Integer,
-                                             ByVal lpString As Integer,
-                                             ByVal lpFileName As String) As Integer
-
   Public Sub New(ByVal Filename As String)
     m_strFilename = Filename
     m_blnIsValid = False
@@ -390,6 +362,26 @@ Public Class IniFile
   Public ReadOnly Property EmailLevel() As Int16
     Get
       Return m_intEmailLevel
+    End Get
+  End Property
+
+  ''' <summary>
+  ''' Gets the folder of MELBETIXSync.log, saved by the editor as TempPath.
+  ''' </summary>
+  ''' <returns>String.</returns>
+  Public ReadOnly Property LogFolder() As String
+    Get
+      Return GetString("General", "TempPath", "")
+    End Get
+  End Property
+
+  ''' <summary>
+  ''' Gets the debug level. Above 0 the log file is written.
+  ''' </summary>
+  ''' <returns>Integer.</returns>
+  Public ReadOnly Property DEBUGLevel() As Integer
+    Get
+      Return GetInteger("General", "DEBUGLevel", 0)
     End Get
   End Property
 

@@ -50,6 +50,7 @@ Public Class Logger
                 objStreamWriter.WriteLine(StrToPrint)
                 objStreamWriter.Flush()
             End If
+            objStreamWriter.Close()
 
             If strWriteInEventLog Then LogEvent(StrToPrint)
             SendNewEmail(strMessage, strSubject)
@@ -127,6 +128,7 @@ Public Class Logger
                 Dim objReader As New StreamReader(objResponse.GetResponseStream)
                 'get return
                 strXML = objReader.ReadToEnd
+                objResponse.Close()
             Catch ex As Exception
                 Throw ex
             End Try

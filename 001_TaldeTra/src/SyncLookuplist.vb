@@ -89,12 +89,11 @@ Partial Public Class SyncLookuplist
 
         Try
             tmrSyncLookuplist.Enabled = False
+            objIniFile = New IniFile(AppDomain.CurrentDomain.BaseDirectory & "\TaldeTra.ini")
+            m_objLogger.objIniFile = objIniFile
             m_objLogger.LogStatus(sbLogText.Append("*"c, 50).ToString, False, False)
             m_objLogger.LogStatus("Starting interval", False, False)
             m_objLogger.LogStatus("Getting configuration settings", False, False)
-
-            objIniFile = New IniFile(AppDomain.CurrentDomain.BaseDirectory & "\TaldeTra.ini")
-            m_objLogger.objIniFile = objIniFile
 
             If Not objIniFile.IsValid Then Throw New Exception(objIniFile.ValidationError)
 
@@ -274,6 +273,7 @@ Partial Public Class SyncLookuplist
 
                     'q is the responsxe string
                     Dim q As String = objReader.ReadToEnd
+                    objResponse.Close()
                     ProcessAcknowledgement(objList, q, objIniFile.EmailLevel)
                 Catch ex As Exception
                     strError = String.Format("Error sending list xml. {0}", ex.ToString)
@@ -368,11 +368,28 @@ Partial Public Class SyncLookuplist
     End Function
 
 
+    Private Function ZipFile(ByVal strList As String, ByVal strZipFolder As String) As String
+        'write the list into a zip archive in the zip folder and return the archive as base64
+        Dim strZipPath As String = strZipFolder & "\lookup_list.zip"
+        Try
+            Using objArchive As New Compression.ZipArchive(New FileStream(strZipPath, FileMode.Create), Compression.ZipArchiveMode.Create)
+                Using objWriter As New StreamWriter(objArchive.CreateEntry("lookup_list.txt").Open, Encoding.ASCII)
+                    objWriter.Write(strList)
+                End Using
+            End Using
+            ZipFile = ReadZipFile(strZipPath)
+        Catch ex As Exception
+            Throw ex
+        End Try
+
+    End Function
+
     Private Function ReadZipFile(ByVal strFileName As String) As String
         Dim myFile As System.IO.FileStream
         Try
             myFile = New System.IO.FileStream(strFileName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
-            Dim binaryData(myFile.Length) As Byte
+            Dim binaryData(myFile.Length - 1) As Byte
+            myFile.Read(binaryData, 0, binaryData.Length)
             myFile.Close()
             ReadZipFile = Convert.ToBase64String(binaryData, 0, binaryData.Length)
         Catch ex As Exception
@@ -479,6 +496,7 @@ Partial Public Class SyncLookuplist
             Dim strXML As String
             'q is the responsxe string
             strXML = objReader.ReadToEnd
+            objResponse.Close()
             xmlDoc = New XmlDocument
             xmlDoc.LoadXml(strXML)
             If Not IsError(xmlDoc) Then

@@ -133,7 +133,7 @@ Public Class Database
             ' by reading the rows.
             strReturnValue = ds.GetXml.ToString
             'Get rid of Carrage Returns line Feeds
-            strReturnValue = strReturnValue.Replace(vbCrLf, "")
+            strReturnValue = strReturnValue.Replace(Environment.NewLine, "")
 
             ' Each check sets its specific code before throwing, so the outer handler keeps
             ' that code instead of Unknown.

@@ -9,6 +9,32 @@ Public Class Logger
 
     Private m_lngNextRunTime As Long
 
+    ''' <summary>
+    ''' Appends a dated "(code) message" line to ManageINI.log in the program's folder, writes it
+    ''' to the event log and sends it as an error notice. Called from Catch blocks, so nothing
+    ''' that fails here is thrown back.
+    ''' </summary>
+    Public Function LogError(ByVal intErrorCode As Integer, ByVal strMessage As String) As Boolean
+        Dim strFolder As String = AppDomain.CurrentDomain.BaseDirectory()
+        Dim strText As String = "(" & intErrorCode & ") " & strMessage
+        Dim objWriter As StreamWriter = Nothing
+
+        Try
+            If CheckIfFolderExits(strFolder) Then
+                objWriter = New StreamWriter(strFolder & "\ManageINI.log", True)
+                objWriter.WriteLine(DateTime.Now.ToString & " -- " & strText)
+            End If
+            LogEvent(strText)
+            LogError = eMail(1, strText)
+        Catch ex As Exception
+            'do not throw, the caller is already handling an error
+        Finally
+            If Not objWriter Is Nothing Then objWriter.Close()
+            objWriter = Nothing
+        End Try
+
+    End Function
+
     Private Function LogEvent(ByVal strMessage As String) As Boolean
 
 
@@ -112,6 +138,7 @@ Public Class Logger
             httpResp = CType(httpReq.GetResponse(), HttpWebResponse)
 
             Dim strResponce As String = New StreamReader(httpResp.GetResponseStream).ReadToEnd
+            httpResp.Close()
 
             ' Only an empty or whitespace-only reply counts as success; any text the service
             ' returns is raised as an error.

@@ -149,6 +149,62 @@ Partial Public Class ManageINI
 
     End Function
 
+    Private Sub ReadINI()
+        Try
+            ' Without a file the fields keep their defaults.
+            If FileExists(m_strINIPath) Then
+                GetGeneralTab(m_strINIPath)
+                bINIRead = True
+            End If
+        Catch exp As Exception
+            MsgBox("Error reading INI file " & m_strINIPath, MsgBoxStyle.Information, Me.Text)
+            m_objLogger.LogError(100, exp.ToString)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Writes every setting of the three tabs, and a [ListN] section for each grid row, into the
+    ''' file at m_strINIPath. The grid already holds each password encrypted.
+    ''' </summary>
+    Private Sub CreateINIFile()
+        Dim objIniFile As New IniFile(m_strINIPath)
+        Dim tblList As DataTable = dtgList.DataSource
+        Dim objDr As DataRow
+        Dim strINISection As String
+
+        With objIniFile
+            .WriteString("General", "Lists", tblList.Rows.Count.ToString)
+            .WriteString("General", "url", txtMELBETIXPostingURL)
+            .WriteString("General", "Delimiter", txtDelimiter.Text)
+            .WriteString("General", "TempPath", txtTempPath.Text)
+            .WriteString("General", "Start", txtStartTime.Text)
+            .WriteString("General", "End", txtEndTime.Text)
+            .WriteString("General", "Interval", txtInterval.Text)
+            .WriteString("General", "MELBETIXUid", txtMELBETIXUserID.Text)
+            .WriteString("General", "MELBETIXPwd", Encrypt(txtMELBETIXPassword.Text))
+            .WriteString("General", "Zip", chkZip.Checked.ToString)
+            .WriteString("General", "ZipDir", txtZipFolder.Text)
+            .WriteString("Sync", "url", txtSyncURL)
+            .WriteString("E-mail", "customer_address", txtCustEmailAdd.Text)
+            .WriteString("E-mail", "url", txtEmailURL)
+            .WriteString("E-mail", "Level", cboLevel.SelectedIndex.ToString)
+
+            ' Sections List1 through ListN follow the grid's rows in order.
+            For intCounter As Int16 = 1 To tblList.Rows.Count
+                objDr = tblList.Rows(intCounter - 1)
+                strINISection = "List" & intCounter
+                .WriteString(strINISection, "DSN", objDr.Item("DSN"))
+                .WriteString(strINISection, "DBUID", objDr.Item("UID"))
+                .WriteString(strINISection, "DBPWD", objDr.Item("PWD"))
+                .WriteString(strINISection, "MELBETIXDrawerID", objDr.Item("Drawer"))
+                .WriteString(strINISection, "MELBETIXListId", objDr.Item("ListID"))
+                .WriteString(strINISection, "DBQuery", objDr.Item("SQL"))
+            Next intCounter
+        End With
+
+        objIniFile = Nothing
+    End Sub
+
     Private Function GetGeneralTab(ByVal strINIFile As String) As String
 
         Dim m_objIniFile As IniFile
