@@ -34,8 +34,20 @@ Public Class EditorTests
     End Sub
 
     ''' <summary>
-    ''' Fills the three tabs as a new user would, starting from the defaults.
+    ''' Fills the three tabs as a new user would, starting from the defaults, changes one text box
+    ''' where strControl names it, and clicks Apply. Returns the message boxes met.
     ''' </summary>
+    Private Function ApplyTabs(ByVal strTempPath As String, Optional ByVal strControl As String = Nothing, Optional ByVal strText As String = Nothing) As List(Of String)
+        Return RunForm(
+            Sub()
+                Dim objForm As EvraZo.ManageINI = OpenEditor()
+                FillTabs(objForm, strTempPath)
+                If strControl IsNot Nothing Then Type(objForm, strControl, strText)
+                Click(objForm, "btnApply")
+                objForm.Close()
+            End Sub)
+    End Function
+
     Private Sub FillTabs(ByVal objForm As Form, ByVal strTempPath As String)
         Type(objForm, "txtMELBETIXUserID", MELBETIXUID)
         Type(objForm, "txtMELBETIXPassword", MELBETIXPWD)
@@ -136,13 +148,7 @@ Public Class EditorTests
     <Fact>
     Public Sub ApplyWritesAFileTheServiceAccepts()
         Dim strTempPath As String = NewFolder()
-        Dim colShown As List(Of String) = RunForm(
-            Sub()
-                Dim objForm As EvraZo.ManageINI = OpenEditor()
-                FillTabs(objForm, strTempPath)
-                Click(objForm, "btnApply")
-                objForm.Close()
-            End Sub)
+        Dim colShown As List(Of String) = ApplyTabs(strTempPath)
 
         Assert.Equal({"INI file created successfully. " & vbCrLf & "Please restart 'MELBETIX Lookup List Sync' service if your changes have to take effect immediately."}, colShown)
         Dim objIni As New TaldeTra.IniFile(IniPath)
@@ -165,14 +171,7 @@ Public Class EditorTests
     <InlineData("txtDelimiter", "", "Please enter delimiter.")>
     <InlineData("txtStartTime", "2300", "Start time should be earlier than end time.")>
     Public Sub ApplyRefusesAnInvalidGeneralTab(ByVal strControl As String, ByVal strText As String, ByVal strMessage As String)
-        Dim colShown As List(Of String) = RunForm(
-            Sub()
-                Dim objForm As EvraZo.ManageINI = OpenEditor()
-                FillTabs(objForm, NewFolder())
-                Type(objForm, strControl, strText)
-                Click(objForm, "btnApply")
-                objForm.Close()
-            End Sub)
+        Dim colShown As List(Of String) = ApplyTabs(NewFolder(), strControl, strText)
 
         Assert.Equal({strMessage}, colShown)
         Assert.False(File.Exists(IniPath))
