@@ -147,19 +147,19 @@ Public Class IniFile
         End If
         ' DBUID.
         objList.DBUserName = GetString(strSection, "DBUID", "")
-        If objList.DataSource.Trim.Length = 0 Then
+        If objList.DBUserName.Trim.Length = 0 Then
           Throw New Exception(String.Format("Error reading INI file.{0}DBUID cannot be blank for {1}.", ControlChars.CrLf, strSection))
         End If
         ' DBPWD
         objList.DBPassword = objEncrypt.Decrypt_DPAPI(GetString(strSection, "DBPWD", ""))
         ' DBQuery.
         objList.DBQuery = GetString(strSection, "DBQuery", "")
-        If objList.DataSource.Trim.Length = 0 Then
+        If objList.DBQuery.Trim.Length = 0 Then
           Throw New Exception(String.Format("Error reading INI file.{0}DBQuery cannot be blank for {1}.", ControlChars.CrLf, strSection))
         End If
         ' MELBETIXDrawerId.
         objList.MELBETIXDrawerId = GetString(strSection, "MELBETIXDrawerID", "")
-        If objList.DataSource.Trim.Length = 0 Then
+        If objList.MELBETIXDrawerId.Trim.Length = 0 Then
           Throw New Exception(String.Format("Error reading INI file.{0}MELBETIXDrawerID cannot be blank for {1}.", ControlChars.CrLf, strSection))
         End If
         ' MELBETIXListId.
@@ -303,13 +303,10 @@ Public Class IniFile
 
   Public ReadOnly Property EmailUrl() As String
     Get
-      ' Decrypts only when Initialize stopped before reading the e-mail url. Otherwise the string
-      ' read there is returned as it was read.
+      ' The field is Nothing only when Initialize stopped before reading it. In that case the
+      ' url is read here, as plain text, without validation.
       If m_strEmailUrl Is Nothing Then
         m_strEmailUrl = GetString("E-mail", "url", "")
-        Dim objEncrypt As Encryption = New Encryption
-        m_strEmailUrl = objEncrypt.Decrypt_DPAPI(m_strEmailUrl)
-        objEncrypt = Nothing
       End If
       Return m_strEmailUrl
     End Get

@@ -94,12 +94,19 @@ Public Class ServiceTests
         Assert.Empty(Directory.GetFiles(m_strServerFolder, "D7-*"))
     End Sub
 
-    <Fact>
-    Public Sub InvalidIniLogsItsErrorAndSetsTheTimerAgain()
-        RunInterval("Lists=2", "Lists=0")
+    ''' <summary>
+    ''' A blank customer address stops Initialize before the e-mail url is read; the notice still
+    ''' reaches the stand-in.
+    ''' </summary>
+    <Theory>
+    <InlineData("Lists=2", "Lists=0", "Lists cannot be 0.")>
+    <InlineData("customer_address=ops@example.com", "customer_address=", "Customer e-mail cannot be blank.")>
+    Public Sub InvalidIniLogsItsErrorAndSetsTheTimerAgain(ByVal strFind As String, ByVal strReplace As String, ByVal strError As String)
+        RunInterval(strFind, strReplace)
 
-        Assert.Contains("-- (100) System.Exception: System.Exception: Error reading INI file." & vbCrLf & "Lists cannot be 0.", LogText)
-        Assert.Contains("Lists cannot be 0.", String.Join("", Directory.GetFiles(EventFolder, "*", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText)))
+        Assert.Contains("-- (100) System.Exception: System.Exception: Error reading INI file." & vbCrLf & strError, LogText)
+        Assert.Contains(strError, String.Join("", Directory.GetFiles(EventFolder, "*", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText)))
+        Assert.Contains(strError, File.ReadAllText(Path.Combine(m_strServerFolder, "mail.txt")))
         Assert.True(Timer.Enabled)
         Assert.Equal(5 * 60000.0, Timer.Interval)
     End Sub
