@@ -43,7 +43,7 @@ Public Class IniFileTests
     <InlineData("End=2400", "End=2500", "End time is invalid.")>
     <InlineData("Lists=2", "Lists=0", "Lists cannot be 0.")>
     <InlineData("[List2]" & vbCrLf & "DSN=" & DSN, "[List2]" & vbCrLf & "DSN=", "DSN cannot be blank for List2.")>
-    <InlineData("DBUID=" & DBUID & vbCrLf & "DBPWD", "DBUID=" & vbCrLf & "DBPWD", "DBUID cannot be blank for List1.")>
+    <InlineData("DBUID=" & DBUID, "DBUID=", "DBUID cannot be blank for List1.")>
     <InlineData("DBQuery=" & QUERY2, "DBQuery=", "DBQuery cannot be blank for List2.")>
     <InlineData("MELBETIXDrawerID=D7", "MELBETIXDrawerID=", "MELBETIXDrawerID cannot be blank for List1.")>
     Public Sub InvalidFileGivesItsValidationError(ByVal strFind As String, ByVal strReplace As String, ByVal strError As String)
