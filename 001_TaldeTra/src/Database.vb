@@ -134,7 +134,7 @@ Public Class Database
       doc = New XmlDocument
       ' GetXml writes each row as an element named after its table, and Fill names the first table
       ' "Table", so "//Table" selects that table's rows. A column whose value is DBNull is left
-      ' out of the row element, so that row yields fewer fields.
+      ' out of the row element, so each field is looked up by its column's name.
       doc.LoadXml(ds.GetXml)
       nlTables = doc.SelectNodes("//Table")
 
@@ -145,10 +145,11 @@ Public Class Database
       For Each nTable In nlTables
         nlColumns = nTable.ChildNodes
         lngColumn = 1
-        For Each nColumn In nlColumns
+        For Each objColumn As DataColumn In ds.Tables(0).Columns
+          nColumn = nTable(XmlConvert.EncodeLocalName(objColumn.ColumnName))
           ' The delimiter goes only between fields. With columns A, B, C and "|", the row is
           ' "A|B|C".
-          strResult.AppendFormat("{0}{1}", nColumn.InnerText, IIf(lngColumn < nlColumns.Count, strDelimiter, ""))
+          strResult.AppendFormat("{0}{1}", If(nColumn Is Nothing, "", nColumn.InnerText), IIf(lngColumn < intColumnCount, strDelimiter, ""))
           lngColumn = lngColumn + 1
         Next
         ' CrLf separates rows, with none after the last row.
@@ -173,6 +174,7 @@ Public Class Database
 
     Finally
 
+      If Not cnn Is Nothing Then cnn.Close()
       strResult = Nothing
       doc = Nothing
       nColumn = Nothing

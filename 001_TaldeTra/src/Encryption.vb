@@ -27,9 +27,8 @@ Public Class Encryption
     Try
       ' Input must be Base64. Convert.FromBase64String throws on bad text and on Nothing.
       Dim EncryptedData As Byte() = Convert.FromBase64String(EncryptedValue)
-      ' ASCII here matches Encrypt_DPAPI. Non-ASCII characters were already turned into '?' when
-      ' encrypting.
-      Return System.Text.Encoding.ASCII.GetString(objProtector.Decrypt(EncryptedData, Nothing))
+      ' UTF-8 here matches Encrypt_DPAPI.
+      Return System.Text.Encoding.UTF8.GetString(objProtector.Decrypt(EncryptedData, Nothing))
     Catch ex As Exception
       Throw
     End Try
@@ -46,7 +45,7 @@ Public Class Encryption
     Dim objProtector As New DataProtection.DataProtector(DataProtection.DataProtector.Store.USE_MACHINE_STORE)
 
     Try
-      Dim strUnprotectedData As Byte() = System.Text.Encoding.ASCII.GetBytes(strValue)
+      Dim strUnprotectedData As Byte() = System.Text.Encoding.UTF8.GetBytes(strValue)
       Return Convert.ToBase64String(objProtector.Encrypt(strUnprotectedData, Nothing))
     Catch ex As Exception
       Throw

@@ -70,7 +70,7 @@ Public Class IniFile
           Throw New Exception(String.Format("Error reading INI file.{0}End time is invalid.", ControlChars.CrLf))
         Else
           ' Unlike the start time, an end hour of 24 is accepted, so "2400" is valid here.
-          If Convert.ToInt16(Left(m_strEndTime, 2)) > 24 Then
+          If Convert.ToInt16(Left(m_strEndTime, 2)) > 24 Or (Convert.ToInt16(Left(m_strEndTime, 2)) = 24 And Convert.ToInt16(Right(m_strEndTime, 2)) > 0) Then
             Throw New Exception(String.Format("Error reading INI file.{0}End time is invalid.", ControlChars.CrLf))
           End If
           If Convert.ToInt16(Right(m_strEndTime, 2)) >= 60 Then
@@ -473,8 +473,8 @@ Public Class IniFile
   Public Sub WriteBoolean(ByVal Section As String, ByVal Key As String, _
   ByVal Value As Boolean)
     Try
-      ' VB converts True to -1, so the file receives "-1" for True and "0" for False.
-      WriteString(Section, Key, CStr(CInt(Value)))
+      ' The file receives "1" for True and "0" for False, as GetBoolean reads them.
+      WriteString(Section, Key, CStr(IIf(Value, 1, 0)))
       Flush()
     Catch ex As Exception
       Throw ex

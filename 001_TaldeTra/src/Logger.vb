@@ -78,7 +78,7 @@ Public Class Logger
             If Not EventLog.SourceExists(strSource) Then EventLog.CreateEventSource(strSource, strLogName)
 
             objEventLog.Source = String.Copy(strSource)
-            EventLog.WriteEntry(strLogName, DateTime.Now.ToString & ControlChars.NewLine & strMessage, EventLogEntryType.Error)
+            EventLog.WriteEntry(strSource, DateTime.Now.ToString & ControlChars.NewLine & strMessage, EventLogEntryType.Error)
             objEventLog.Close()
 
             Return True

@@ -102,7 +102,7 @@ Partial Public Class SyncLookuplist
             If m_dtTodayDate = DateTime.MinValue Then
                 m_dtTodayDate = Now()
                 SyncNewURL(objIniFile)
-            ElseIf DateDiff(DateInterval.Day, m_dtTodayDate, Now()) > 1 Then
+            ElseIf m_dtTodayDate.Date <> Now().Date Then
                 'day is different, get new URL's
                 m_dtTodayDate = Now()
                 SyncNewURL(objIniFile)
@@ -129,17 +129,17 @@ Partial Public Class SyncLookuplist
     Private Function SleepDuration(ByRef objIniFile As IniFile) As Long
         'calculate the sleep time based on the current time and interval time passed through the ini file
         'if interval time is passed as 0 then the duration is until the next start time of the next dat
-        Dim intStartHour As Int16 = Convert.ToInt16(Left(objIniFile.StartTime, 2))
-        Dim intStartMin As Int16 = Convert.ToInt16(Right(objIniFile.StartTime, 2))
-        Dim intEndHour As Int16 = Convert.ToInt16(Left(objIniFile.EndTime, 2))
-        Dim intEndMin As Int16 = Convert.ToInt16(Right(objIniFile.EndTime, 2))
-
-        Dim dtStartTime As DateTime = DateTime.Today.AddHours(intStartHour).AddMinutes(intStartMin)
-        Dim dtEndTime As DateTime = DateTime.Today.AddHours(intEndHour).AddMinutes(intEndMin)
-
-        Dim dtCurrentTime As DateTime = DateTime.Now()
-
         Try
+            Dim intStartHour As Int16 = Convert.ToInt16(Left(objIniFile.StartTime, 2))
+            Dim intStartMin As Int16 = Convert.ToInt16(Right(objIniFile.StartTime, 2))
+            Dim intEndHour As Int16 = Convert.ToInt16(Left(objIniFile.EndTime, 2))
+            Dim intEndMin As Int16 = Convert.ToInt16(Right(objIniFile.EndTime, 2))
+
+            Dim dtStartTime As DateTime = DateTime.Today.AddHours(intStartHour).AddMinutes(intStartMin)
+            Dim dtEndTime As DateTime = DateTime.Today.AddHours(intEndHour).AddMinutes(intEndMin)
+
+            Dim dtCurrentTime As DateTime = DateTime.Now()
+
             'make the current time ends in 00.00 seconds
             dtCurrentTime = dtCurrentTime.AddSeconds(dtCurrentTime.Second * -1)
 
@@ -327,8 +327,8 @@ Partial Public Class SyncLookuplist
             FileGet(iFileNum, arrBytes)
             FileClose(iFileNum)
 
-            ' ascii encoding
-            Dim asciiArray As Byte() = Encoding.ASCII.GetBytes(strList)
+            ' UTF-8 encoding, which keeps characters outside ASCII
+            Dim asciiArray As Byte() = Encoding.UTF8.GetBytes(strList)
 
             'base64 string
             Dim myBase64String As String = Convert.ToBase64String(asciiArray)
@@ -373,7 +373,7 @@ Partial Public Class SyncLookuplist
         Dim strZipPath As String = strZipFolder & "\lookup_list.zip"
         Try
             Using objArchive As New Compression.ZipArchive(New FileStream(strZipPath, FileMode.Create), Compression.ZipArchiveMode.Create)
-                Using objWriter As New StreamWriter(objArchive.CreateEntry("lookup_list.txt").Open, Encoding.ASCII)
+                Using objWriter As New StreamWriter(objArchive.CreateEntry("lookup_list.txt").Open, New UTF8Encoding(False))
                     objWriter.Write(strList)
                 End Using
             End Using

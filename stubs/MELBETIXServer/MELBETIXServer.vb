@@ -110,12 +110,12 @@ Public Class MELBETIXServer
             Dim arrList As Byte() = Convert.FromBase64String(InnerText(xmlDoc, "list"))
             If InnerText(xmlDoc, "zip") = "1" Then
                 Using objArchive As New ZipArchive(New MemoryStream(arrList), ZipArchiveMode.Read)
-                    Using objReader As New StreamReader(objArchive.Entries(0).Open, Encoding.ASCII)
+                    Using objReader As New StreamReader(objArchive.Entries(0).Open, Encoding.UTF8)
                         strText = objReader.ReadToEnd
                     End Using
                 End Using
             Else
-                strText = Encoding.ASCII.GetString(arrList)
+                strText = Encoding.UTF8.GetString(arrList)
             End If
             File.WriteAllText(Path.Combine(m_strFolder, InnerText(xmlDoc, "drawer_id") & "-" & InnerText(xmlDoc, "list_id") & ".txt"), strText)
             Return Acknowledgement(1, "List received.")

@@ -68,6 +68,8 @@ Public Class IniFileTests
                      File.ReadAllText(IniPath))
         Assert.Equal("http://new", objIni.GetString("SYNC", "Url", ""))
         Assert.Equal(2, objIni.GetInteger("General", "Added", 0))
+        objIni.WriteBoolean("General", "Zip", True)
+        Assert.True(objIni.GetBoolean("General", "Zip", False))
     End Sub
 
 End Class

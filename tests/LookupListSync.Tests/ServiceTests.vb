@@ -45,7 +45,7 @@ Public Class ServiceTests
         RunInterval()
 
         Assert.Equal("1|A" & vbCrLf & "2|B & C", File.ReadAllText(Path.Combine(m_strServerFolder, "D7-11.txt")))
-        Assert.Equal("B & C" & vbCrLf & "A", File.ReadAllText(Path.Combine(m_strServerFolder, "D7-12.txt")))
+        Assert.Equal("|3" & vbCrLf & "B & C|2", File.ReadAllText(Path.Combine(m_strServerFolder, "D7-12.txt")))
         Dim objIni As New TaldeTra.IniFile(IniPath)
         Assert.Equal(m_objServer.BaseUrl & "sync", objIni.GetString("Sync", "url", ""))
         Assert.Equal(m_objServer.BaseUrl & "lookuplist", objIni.MELBETIXListUrl)
@@ -66,10 +66,10 @@ Public Class ServiceTests
         RunInterval("Zip=False" & vbCrLf & "ZipDir=", "Zip=True" & vbCrLf & "ZipDir=" & strZipFolder)
 
         Assert.Equal("1|A" & vbCrLf & "2|B & C", File.ReadAllText(Path.Combine(m_strServerFolder, "D7-11.txt")))
-        Assert.Equal("B & C" & vbCrLf & "A", File.ReadAllText(Path.Combine(m_strServerFolder, "D7-12.txt")))
+        Assert.Equal("|3" & vbCrLf & "B & C|2", File.ReadAllText(Path.Combine(m_strServerFolder, "D7-12.txt")))
         Using objArchive As ZipArchive = ZipFile.OpenRead(Path.Combine(strZipFolder, "lookup_list.zip"))
             Using objReader As New StreamReader(objArchive.Entries(0).Open)
-                Assert.Equal("B & C" & vbCrLf & "A", objReader.ReadToEnd)
+                Assert.Equal("|3" & vbCrLf & "B & C|2", objReader.ReadToEnd)
             End Using
         End Using
     End Sub
@@ -94,21 +94,31 @@ Public Class ServiceTests
         Assert.Empty(Directory.GetFiles(m_strServerFolder, "D7-*"))
     End Sub
 
+    <Fact>
+    Public Sub ListWithNoRowsLogsItsErrorAndClosesItsConnection()
+        Dim intConnections As Integer = Connections()
+        RunInterval(QUERY1, "select id from empty_items")
+
+        Assert.Contains("(399) Error in ProcessClientSync. System.Exception: SQL query returned zero rows.", LogText)
+        Assert.Equal(intConnections, Connections())
+    End Sub
+
     ''' <summary>
     ''' A blank customer address stops Initialize before the e-mail url is read; the notice still
-    ''' reaches the stand-in.
+    ''' reaches the stand-in. A start that is not a time leaves SleepDuration its 30 seconds.
     ''' </summary>
     <Theory>
-    <InlineData("Lists=2", "Lists=0", "Lists cannot be 0.")>
-    <InlineData("customer_address=ops@example.com", "customer_address=", "Customer e-mail cannot be blank.")>
-    Public Sub InvalidIniLogsItsErrorAndSetsTheTimerAgain(ByVal strFind As String, ByVal strReplace As String, ByVal strError As String)
+    <InlineData("Lists=2", "Lists=0", "Lists cannot be 0.", 5 * 60000.0)>
+    <InlineData("customer_address=ops@example.com", "customer_address=", "Customer e-mail cannot be blank.", 5 * 60000.0)>
+    <InlineData("Start=0000", "Start=ab", "Start time is invalid.", 30000.0)>
+    Public Sub InvalidIniLogsItsErrorAndSetsTheTimerAgain(ByVal strFind As String, ByVal strReplace As String, ByVal strError As String, ByVal dblInterval As Double)
         RunInterval(strFind, strReplace)
 
         Assert.Contains("-- (100) System.Exception: System.Exception: Error reading INI file." & vbCrLf & strError, LogText)
-        Assert.Contains(strError, String.Join("", Directory.GetFiles(EventFolder, "*", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText)))
+        Assert.Contains("Source: " & AppDomain.CurrentDomain.FriendlyName & vbLf, EventEntry(strError))
         Assert.Contains(strError, File.ReadAllText(Path.Combine(m_strServerFolder, "mail.txt")))
         Assert.True(Timer.Enabled)
-        Assert.Equal(5 * 60000.0, Timer.Interval)
+        Assert.Equal(dblInterval, Timer.Interval)
     End Sub
 
     ''' <summary>

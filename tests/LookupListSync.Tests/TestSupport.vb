@@ -22,7 +22,7 @@ Public Module TestSupport
     Public Const MELBETIXUID As String = "drawer_user"
     Public Const MELBETIXPWD As String = "melbetix_pw"
     Public Const QUERY1 As String = "select id, name from lookup_items where id < 3 order by id"
-    Public Const QUERY2 As String = "select name from lookup_items where id < 3 order by id desc"
+    Public Const QUERY2 As String = "select name, id from lookup_items where id > 1 order by id desc"
 
     Public ReadOnly Folder As String = AppDomain.CurrentDomain.BaseDirectory
     Public ReadOnly IniPath As String = Path.Combine(Folder, "TaldeTra.ini")
@@ -61,6 +61,25 @@ Public Module TestSupport
             File.Delete(strFile)
         Next
     End Sub
+
+    ''' <summary>
+    ''' The text of the event log entry that holds strText.
+    ''' </summary>
+    Public Function EventEntry(ByVal strText As String) As String
+        Return Directory.GetFiles(EventFolder, "*", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText).FirstOrDefault(Function(strEntry) strEntry.Contains(strText))
+    End Function
+
+    ''' <summary>
+    ''' The number of connections that the test database has open.
+    ''' </summary>
+    Public Function Connections() As Integer
+        Using cnn As New OdbcConnection(String.Format("DSN={0};UID={1};PWD={2}", DSN, DBUID, DBPWD))
+            cnn.Open()
+            Using cmd As New OdbcCommand("SELECT count(*) FROM pg_stat_activity WHERE datname = 'lookups'", cnn)
+                Return CInt(cmd.ExecuteScalar)
+            End Using
+        End Using
+    End Function
 
     Public Function NewFolder() As String
         Dim strFolder As String = Path.Combine(Path.GetTempPath, "lls-" & Guid.NewGuid.ToString("N"))
