@@ -83,6 +83,7 @@ Public Class Database
         Dim strReturnValue As String = String.Empty
 
         Try
+            m_intErrorID = 0
             Dim intTableCount As Integer
             Dim intColCount As Integer
             Dim intLoopCounter As Integer
@@ -157,13 +158,28 @@ Public Class Database
                 m_intErrorID = DBErrors.NoRows
                 Throw New Exception("SQL query returned zero rows.")
             End If
+            ' A DBNull value has no element in the XML and an empty one is written "<name />",
+            ' so each row gets both tags of every column, in column order, before they go.
+            Dim doc As New Xml.XmlDocument
+            doc.PreserveWhitespace = True
+            doc.LoadXml(strReturnValue)
+            For Each nRow As Xml.XmlNode In doc.DocumentElement.SelectNodes("Table")
+                Dim nColumn As Xml.XmlElement = Nothing
+                For intLoopCounter = 0 To intColCount - 1
+                    strColHdr = Xml.XmlConvert.EncodeLocalName(ds.Tables(0).Columns(intLoopCounter).ColumnName)
+                    If nRow(strColHdr) Is Nothing Then nRow.InsertAfter(doc.CreateElement(strColHdr), nColumn)
+                    nColumn = nRow(strColHdr)
+                    nColumn.IsEmpty = False
+                Next
+            Next
+            strReturnValue = doc.OuterXml
+
             'chop off the column header start and ends 
             'leaves us with just the values and the specified delimeter
             For intLoopCounter = 0 To intColCount - 1
-                ' A DBNull value has no element in the XML, so that row ends up with one
-                ' delimiter fewer.
-                strColHdr = "<" & ds.Tables(0).Columns(intLoopCounter).ColumnName & ">"
-                strColEndHdr = "</" & ds.Tables(0).Columns(intLoopCounter).ColumnName & ">"
+                ' The XML names a column as XmlConvert encodes it, so a space becomes "_x0020_".
+                strColHdr = "<" & Xml.XmlConvert.EncodeLocalName(ds.Tables(0).Columns(intLoopCounter).ColumnName) & ">"
+                strColEndHdr = "</" & Xml.XmlConvert.EncodeLocalName(ds.Tables(0).Columns(intLoopCounter).ColumnName) & ">"
                 strReturnValue = strReturnValue.Replace(strColHdr, "")
                 ' The last column's end tag becomes nothing, so rows carry no trailing
                 ' delimiter.
@@ -187,14 +203,13 @@ Public Class Database
             strReturnValue = strReturnValue.Replace("<NewDataSet>  ", "")
             strReturnValue = strReturnValue.Replace("<NewDataSet>", "")
             strReturnValue = strReturnValue.Replace("</NewDataSet>", "")
-            ' Only a "|" delimiter has the following indentation removed. With any other
-            ' delimiter the spaces stay at the start of each value.
-            strReturnValue = strReturnValue.Replace("|    ", "|")
+            ' The indentation that follows each delimiter is removed.
+            strReturnValue = strReturnValue.Replace(strDelimiter & "    ", strDelimiter)
             ' Unescaping comes after all tag removal, so escaped text inside a value is never
             ' taken for a tag.
-            strReturnValue = strReturnValue.Replace("&amp;", "&")
             strReturnValue = strReturnValue.Replace("&lt;", "<")
             strReturnValue = strReturnValue.Replace("&gt;", ">")
+            strReturnValue = strReturnValue.Replace("&amp;", "&")
 
             cnn.Close()
 
@@ -208,6 +223,7 @@ Public Class Database
             Throw ex
 
         Finally
+            If Not cnn Is Nothing Then cnn.Close()
             adptr = Nothing
             ds = Nothing
             cnn = Nothing

@@ -67,7 +67,7 @@ Public Class Encryption
             ' The input must be Base64 as produced by Encrypt_DPAPI. Any other text throws a
             ' FormatException to the caller.
             Dim encrbytes() As Byte = Convert.FromBase64String(EncryptedValue)
-            Return System.Text.Encoding.ASCII.GetString(prot.Decrypt(encrbytes, Nothing))
+            Return System.Text.Encoding.UTF8.GetString(prot.Decrypt(encrbytes, Nothing))
         Catch ex As Exception
             ' A bare Throw keeps the original stack trace.
             Throw
@@ -77,9 +77,8 @@ Public Class Encryption
     Public Function Encrypt_DPAPI(ByVal strValue As String) As String
         Dim prot As New DataProtection.DataProtector(DataProtection.DataProtector.Store.USE_MACHINE_STORE)
         Try
-            ' This must match the ASCII decoding in Decrypt_DPAPI. Characters outside ASCII
-            ' become "?" here, so such a password does not come back unchanged.
-            Dim decrbytes() As Byte = System.Text.Encoding.ASCII.GetBytes(strValue)
+            ' This must match the UTF-8 decoding in Decrypt_DPAPI.
+            Dim decrbytes() As Byte = System.Text.Encoding.UTF8.GetBytes(strValue)
             Return Convert.ToBase64String(prot.Encrypt(decrbytes, Nothing))
         Catch ex As Exception
             Throw

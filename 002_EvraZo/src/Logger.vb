@@ -52,7 +52,7 @@ Public Class Logger
             End If
 
             objLog.Source = String.Copy(strSource)
-            objLog.WriteEntry(strLog, DateTime.Now.ToString & vbCrLf & strMessage, EventLogEntryType.Error)
+            objLog.WriteEntry(strSource, DateTime.Now.ToString & vbCrLf & strMessage, EventLogEntryType.Error)
             objLog.Close()
             LogEvent = True
         Catch ex As Exception

@@ -74,7 +74,11 @@ Public Class Preview
 #End Region
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        MsgBox(Decrypt_DPAPI(Me.txtPreview.Text))
+        Try
+            MsgBox(Decrypt_DPAPI(Me.txtPreview.Text))
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, Me.Text)
+        End Try
     End Sub
 
     Public Function Decrypt_DPAPI(ByVal EncryptedValue As String) As String
@@ -83,8 +87,8 @@ Public Class Preview
         Try
             ' The whole text box must be one Base64 string protected under the machine store.
             ' Anything else throws, and the exception goes on to the caller. The bytes are read as
-            ' ASCII.
-            Return (System.Text.Encoding.ASCII.GetString(objDP.Decrypt(System.Convert.FromBase64String(EncryptedValue), Nothing)))
+            ' UTF-8, as Encrypt_DPAPI writes them.
+            Return (System.Text.Encoding.UTF8.GetString(objDP.Decrypt(System.Convert.FromBase64String(EncryptedValue), Nothing)))
         Catch ex As Exception
             Throw
         End Try

@@ -781,7 +781,7 @@ FunctionExit:
 
     Private Function isValidEmail(ByVal strEmail As String) As Boolean
         Try
-            If Regex.IsMatch(strEmail, "\w+([-+.]\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*") Then
+            If Regex.IsMatch(strEmail, "^\w+([-+.]\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*$") Then
                 Return True
             Else
                 Return False

@@ -191,7 +191,7 @@ Public Class EditorTests
         objServer.Stop()
 
         Assert.Contains(" -- (201) Error Executing SQL statement", File.ReadAllText(Path.Combine(Folder, "ManageINI.log")))
-        Assert.Contains("(201) Error Executing SQL statement", String.Join("", Directory.GetFiles(EventFolder, "*", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText)))
+        Assert.Contains("Source: " & AppDomain.CurrentDomain.FriendlyName & vbLf, EventEntry("(201) Error Executing SQL statement"))
         Assert.Contains("<client_list_email><to_address>ops@example.com</to_address><cc_address></cc_address><message_subject>MELBETIX Client List Sync: - Error</message_subject><message_body>(201) Error Executing SQL statement</message_body></client_list_email>",
                         File.ReadAllText(Path.Combine(strServerFolder, "mail.txt")))
     End Sub
