@@ -327,7 +327,7 @@ Partial Public Class SyncLookuplist
             FileGet(iFileNum, arrBytes)
             FileClose(iFileNum)
 
-            ' UTF-8 encoding, which keeps characters outside ASCII
+            ' utf-8 encoding
             Dim asciiArray As Byte() = Encoding.UTF8.GetBytes(strList)
 
             'base64 string

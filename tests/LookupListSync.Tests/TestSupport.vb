@@ -21,6 +21,7 @@ Public Module TestSupport
     Public Const DBPWD As String = "lookup_pw"
     Public Const MELBETIXUID As String = "drawer_user"
     Public Const MELBETIXPWD As String = "melbetix_pw"
+    Public Const CONNECTION As String = "DSN=" & DSN & ";UID=" & DBUID & ";PWD=" & DBPWD
     Public Const QUERY1 As String = "select id, name from lookup_items where id < 3 order by id"
     Public Const QUERY2 As String = "select name, id from lookup_items where id > 1 order by id desc"
 
@@ -38,7 +39,7 @@ Public Module TestSupport
     Public Sub Prepare()
         If Not m_blnReady Then
             Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & EventFolder)
-            Using cnn As New OdbcConnection(String.Format("DSN={0};UID={1};PWD={2}", DSN, DBUID, DBPWD))
+            Using cnn As New OdbcConnection(CONNECTION)
                 cnn.Open()
                 Using cmd As New OdbcCommand("DROP TABLE IF EXISTS lookup_items; CREATE TABLE lookup_items (id integer, name text); CREATE TABLE IF NOT EXISTS empty_items (id integer)", cnn)
                     cmd.ExecuteNonQuery()
@@ -73,7 +74,7 @@ Public Module TestSupport
     ''' The number of connections that the test database has open.
     ''' </summary>
     Public Function Connections() As Integer
-        Using cnn As New OdbcConnection(String.Format("DSN={0};UID={1};PWD={2}", DSN, DBUID, DBPWD))
+        Using cnn As New OdbcConnection(CONNECTION)
             cnn.Open()
             Using cmd As New OdbcCommand("SELECT count(*) FROM pg_stat_activity WHERE datname = 'lookups'", cnn)
                 Return CInt(cmd.ExecuteScalar)
