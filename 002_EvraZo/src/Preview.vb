@@ -46,22 +46,22 @@ Public Class Preview
             ' into one string with "|" between values.
             Me.txtPreview.Text = Me.m_objDB.Execute(Me.m_strQuery, "|")
         Catch ex As Exception
-            ' ErrorID is read only after Execute throws. Codes 1 and 2 both give the connection
-            ' message.
+            ' ErrorID is read only after Execute throws. Connection and OpenError both give the
+            ' connection message.
             Select Case Me.m_objDB.ErrorID
-                Case 1
+                Case Database.DBErrors.Connection
                     strMsg = "Unable to connect to the database using the given connection details. Please check the log file for more details."
-                Case 4
+                Case Database.DBErrors.Executing
                     strMsg = "Error in executing the query. Please check the log file for more details."
-                Case 32
+                Case Database.DBErrors.NoColumns
                     strMsg = "Query returned zero columns. Please check the log file for more details."
-                Case 16
+                Case Database.DBErrors.NoRows
                     strMsg = "Query returned zero rows. Please check the log file for more details."
-                Case 8
+                Case Database.DBErrors.NoTables
                     strMsg = "Query returned zero tables. Please check the log file for more details."
-                Case 2
+                Case Database.DBErrors.OpenError
                     strMsg = "Unable to connect to the database using the given connection details. Please check the log file for more details."
-                Case 64
+                Case Database.DBErrors.Unknown
                     strMsg = "Unknow error occurred. Please check the log file for more details."
             End Select
             MsgBox(strMsg, MsgBoxStyle.Information, Me.Text)
