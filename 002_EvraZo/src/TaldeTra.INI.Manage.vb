@@ -17,9 +17,9 @@ Partial Public Class ManageINI
     ''' </summary>
     Private m_strINIPath As String = Application.StartupPath & "\" & "TaldeTra.ini"
 
-    Private txtMELBETIXPostingURL As String = ""
-    Private txtEmailURL As String = ""
-    Private txtSyncURL As String = ""
+    Private m_strMELBETIXPostingURL As String = ""
+    Private m_strEmailURL As String = ""
+    Private m_strSyncURL As String = ""
 
 
 #End Region
@@ -174,7 +174,7 @@ Partial Public Class ManageINI
 
         With objIniFile
             .WriteString("General", "Lists", tblList.Rows.Count.ToString)
-            .WriteString("General", "url", txtMELBETIXPostingURL)
+            .WriteString("General", "url", m_strMELBETIXPostingURL)
             .WriteString("General", "Delimiter", txtDelimiter.Text)
             .WriteString("General", "TempPath", txtTempPath.Text)
             .WriteString("General", "Start", txtStartTime.Text)
@@ -184,9 +184,9 @@ Partial Public Class ManageINI
             .WriteString("General", "MELBETIXPwd", Encrypt(txtMELBETIXPassword.Text))
             .WriteString("General", "Zip", chkZip.Checked.ToString)
             .WriteString("General", "ZipDir", txtZipFolder.Text)
-            .WriteString("Sync", "url", txtSyncURL)
+            .WriteString("Sync", "url", m_strSyncURL)
             .WriteString("E-mail", "customer_address", txtCustEmailAdd.Text)
-            .WriteString("E-mail", "url", txtEmailURL)
+            .WriteString("E-mail", "url", m_strEmailURL)
             .WriteString("E-mail", "Level", cboLevel.SelectedIndex.ToString)
 
             ' Sections List1 through ListN follow the grid's rows in order.
@@ -207,32 +207,32 @@ Partial Public Class ManageINI
 
     Private Function GetGeneralTab(ByVal strINIFile As String) As String
 
-        Dim m_objIniFile As IniFile
+        Dim objIniFile As IniFile
 
         Try
 
-            m_objIniFile = New IniFile(strINIFile)
+            objIniFile = New IniFile(strINIFile)
             ' Lists is read as text and converted to Int16. A missing or non-numeric value throws
             ' here, so the handler below skips every setting and list after this line.
-            m_intNoOfList = m_objIniFile.GetString("General", "Lists", "")
-            txtMELBETIXPostingURL = m_objIniFile.GetString("General", "url", "")
-            txtSyncURL = m_objIniFile.GetString("Sync", "url", "")
-            txtDelimiter.Text = m_objIniFile.GetString("General", "Delimiter", "")
-            txtTempPath.Text = m_objIniFile.GetString("General", "TempPath", "")
-            txtStartTime.Text = m_objIniFile.GetString("General", "Start", "")
-            txtEndTime.Text = m_objIniFile.GetString("General", "End", "")
-            txtInterval.Text = m_objIniFile.GetString("General", "Interval", "")
-            txtMELBETIXUserID.Text = m_objIniFile.GetString("General", "MELBETIXUid", "")
-            txtMELBETIXPassword.Text = Decrypt(m_objIniFile.GetString("General", "MELBETIXPwd", ""))
+            m_intNoOfList = objIniFile.GetString("General", "Lists", "")
+            m_strMELBETIXPostingURL = objIniFile.GetString("General", "url", "")
+            m_strSyncURL = objIniFile.GetString("Sync", "url", "")
+            txtDelimiter.Text = objIniFile.GetString("General", "Delimiter", "")
+            txtTempPath.Text = objIniFile.GetString("General", "TempPath", "")
+            txtStartTime.Text = objIniFile.GetString("General", "Start", "")
+            txtEndTime.Text = objIniFile.GetString("General", "End", "")
+            txtInterval.Text = objIniFile.GetString("General", "Interval", "")
+            txtMELBETIXUserID.Text = objIniFile.GetString("General", "MELBETIXUid", "")
+            txtMELBETIXPassword.Text = Decrypt(objIniFile.GetString("General", "MELBETIXPwd", ""))
             ' Convert.ToBoolean accepts only "True" or "False", in any case. Any other text
             ' throws, and the remaining settings and lists are not loaded. A missing key counts as
             ' True, with c:\temp as the default zip folder.
-            If Convert.ToBoolean(m_objIniFile.GetString("General", "Zip", "True").Trim.ToUpper) Then
+            If Convert.ToBoolean(objIniFile.GetString("General", "Zip", "True").Trim.ToUpper) Then
 
                 chkZip.Checked = True
                 txtZipFolder.Enabled = True
                 btnZipFldBrowse.Enabled = True
-                txtZipFolder.Text = m_objIniFile.GetString("General", "ZipDir", "c:\temp").Trim
+                txtZipFolder.Text = objIniFile.GetString("General", "ZipDir", "c:\temp").Trim
             Else
 
                 chkZip.Checked = False
@@ -256,12 +256,12 @@ Partial Public Class ManageINI
             For intCounter As Int16 = 1 To m_intNoOfList
 
                 strINISection = "List" & intCounter
-                strDSN = m_objIniFile.GetString(strINISection, "DSN", "")
-                strUID = m_objIniFile.GetString(strINISection, "DBUID", "")
-                strPWD = m_objIniFile.GetString(strINISection, "DBPWD", "")
-                strMELBETIXDrawerID = m_objIniFile.GetString(strINISection, "MELBETIXDrawerID", "")
-                strMELBETIXListId = m_objIniFile.GetString(strINISection, "MELBETIXListId", "")
-                strDBQuery = m_objIniFile.GetString(strINISection, "DBQuery", "")
+                strDSN = objIniFile.GetString(strINISection, "DSN", "")
+                strUID = objIniFile.GetString(strINISection, "DBUID", "")
+                strPWD = objIniFile.GetString(strINISection, "DBPWD", "")
+                strMELBETIXDrawerID = objIniFile.GetString(strINISection, "MELBETIXDrawerID", "")
+                strMELBETIXListId = objIniFile.GetString(strINISection, "MELBETIXListId", "")
+                strDBQuery = objIniFile.GetString(strINISection, "DBQuery", "")
                 With dtgList
                     FillList(.DataSource, strDSN, strUID, strPWD, strMELBETIXDrawerID, strMELBETIXListId, strDBQuery)
                 End With
@@ -276,9 +276,9 @@ Partial Public Class ManageINI
 
     Private Function LoadEmail(ByVal strINIFile As String) As Boolean
         Try
-            Dim m_objIniFile As IniFile
+            Dim objIniFile As IniFile
             Dim bGofilesync As Boolean
-            m_objIniFile = New IniFile(strINIFile)
+            objIniFile = New IniFile(strINIFile)
 
             ' Only a match past the first character of the path counts. For such a file the E-mail
             ' fields keep their current values.
@@ -286,11 +286,11 @@ Partial Public Class ManageINI
                 bGofilesync = True
             End If
             If bGofilesync Then GoTo FunctionExit
-            txtCustEmailAdd.Text = m_objIniFile.GetString("E-mail", "customer_address", "")
+            txtCustEmailAdd.Text = objIniFile.GetString("E-mail", "customer_address", "")
 
-            txtEmailURL = m_objIniFile.GetString("E-mail", "url", "")
+            m_strEmailURL = objIniFile.GetString("E-mail", "url", "")
             ' 0 selects "Errors Only". Any other stored integer selects "Success and errors".
-            If m_objIniFile.GetInteger("E-mail", "Level", 0) = 0 Then
+            If objIniFile.GetInteger("E-mail", "Level", 0) = 0 Then
                 Me.cboLevel.SelectedIndex = 0
             Else
                 Me.cboLevel.SelectedIndex = 1
@@ -338,10 +338,10 @@ FunctionExit:
     ''' On failure the message is shown and Nothing is returned.
     ''' </summary>
     Private Function Encrypt(ByVal strValue As String) As String
-        Dim objEncyrpt As EvraZo.Encryption
+        Dim objEncrypt As EvraZo.Encryption
         Try
-            objEncyrpt = New EvraZo.Encryption
-            Return (objEncyrpt.Encrypt_DPAPI(strValue))
+            objEncrypt = New EvraZo.Encryption
+            Return (objEncrypt.Encrypt_DPAPI(strValue))
 
         Catch exp As Exception
             MsgBox("System error occurred. Check the log file for more details.", MsgBoxStyle.Information, Me.Text)
@@ -349,28 +349,28 @@ FunctionExit:
 
         Finally
 
-            objEncyrpt = Nothing
+            objEncrypt = Nothing
 
         End Try
     End Function
 
     Private Function Decrypt(ByVal strValue As String) As String
-        Dim objEncyrpt As EvraZo.Encryption
+        Dim objEncrypt As EvraZo.Encryption
         Try
             ' An empty stored value returns "" without calling DPAPI, so a missing password loads
             ' as a blank field.
             If strValue.Length = 0 Then
                 Return ""
             End If
-            objEncyrpt = New EvraZo.Encryption
-            Return (objEncyrpt.Decrypt_DPAPI(strValue))
+            objEncrypt = New EvraZo.Encryption
+            Return (objEncrypt.Decrypt_DPAPI(strValue))
 
         Catch exp As Exception
             MsgBox("System error occurred. Check the log file for more details.", MsgBoxStyle.Information, Me.Text)
             m_objLogger.LogError(502, exp.ToString)
 
         Finally
-            objEncyrpt = Nothing
+            objEncrypt = Nothing
         End Try
     End Function
 
@@ -793,12 +793,12 @@ FunctionExit:
         Try
             ' Defaults apply only when no posting URL was read. They also replace any delimiter
             ' and level that were loaded.
-            If txtMELBETIXPostingURL.Trim.Length = 0 Then
+            If m_strMELBETIXPostingURL.Trim.Length = 0 Then
                 cboLevel.SelectedIndex = 0
-                txtMELBETIXPostingURL = "https://member2.docportal.example/enterdocs/lookuplistimporter.asp"
+                m_strMELBETIXPostingURL = "https://member2.docportal.example/enterdocs/lookuplistimporter.asp"
                 txtDelimiter.Text = "|"
-                txtEmailURL = "https://member2.docportal.example/MELBETIXEmail.asp"
-                txtSyncURL = "https://www.docportal.example/sync_urls.asp"
+                m_strEmailURL = "https://member2.docportal.example/MELBETIXEmail.asp"
+                m_strSyncURL = "https://www.docportal.example/sync_urls.asp"
             End If
         Catch exp As Exception
             MsgBox("System error occurred. Check the log file for more details.", MsgBoxStyle.Information, Me.Text)
