@@ -35,7 +35,7 @@ Public Class Logger
         End Set
     End Property
 
-    Public Function LogStatus(ByVal strMessage As String, ByVal strWriteInEventLog As Boolean, ByVal strSubject As Boolean) As Boolean
+    Public Function LogStatus(ByVal strMessage As String, ByVal blnWriteInEventLog As Boolean, ByVal blnSuccess As Boolean) As Boolean
         Dim objStreamWriter As StreamWriter = Nothing
 
         Try
@@ -52,8 +52,8 @@ Public Class Logger
             End If
             objStreamWriter.Close()
 
-            If strWriteInEventLog Then LogEvent(StrToPrint)
-            SendNewEmail(strMessage, strSubject)
+            If blnWriteInEventLog Then LogEvent(StrToPrint)
+            SendNewEmail(strMessage, blnSuccess)
             Return True
 
         Catch Ex As Exception
@@ -72,12 +72,12 @@ Public Class Logger
             Dim strLogName As String
 
             strFriendlyName = AppDomain.CurrentDomain.FriendlyName
-            strSource = String.Copy(strFriendlyName)
+            strSource = strFriendlyName
             strLogName = strFriendlyName & " " & "Log"
 
             If Not EventLog.SourceExists(strSource) Then EventLog.CreateEventSource(strSource, strLogName)
 
-            objEventLog.Source = String.Copy(strSource)
+            objEventLog.Source = strSource
             EventLog.WriteEntry(strSource, DateTime.Now.ToString & ControlChars.NewLine & strMessage, EventLogEntryType.Error)
             objEventLog.Close()
 
@@ -101,12 +101,12 @@ Public Class Logger
         End Try
     End Function
 
-    Private Function SendNewEmail(ByVal strMessage As String, ByVal strSubject As Boolean) As Boolean
+    Private Function SendNewEmail(ByVal strMessage As String, ByVal blnSuccess As Boolean) As Boolean
         Dim strXML As String
         Dim strSubjectTxt As String
         Try
             'build xml for e-mail
-            If strSubject Then
+            If blnSuccess Then
                 strSubjectTxt = "MELBETIX Lookup List Sync success"
             Else
                 strSubjectTxt = "MELBETIX Lookup List Sync Error"

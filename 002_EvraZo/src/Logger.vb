@@ -42,7 +42,7 @@ Public Class Logger
         Dim objLog As New EventLog()
         Try
             Dim strApp As String = AppDomain.CurrentDomain.FriendlyName
-            Dim strSource As String = String.Copy(strApp)
+            Dim strSource As String = strApp
             Dim strLog As String = strApp & " " & "Log"
             ' Any failure from here on, such as lacking rights to read or create the source, lands
             ' in the Catch and the function returns False.
@@ -51,7 +51,7 @@ Public Class Logger
                 EventLog.CreateEventSource(strSource, strLog)
             End If
 
-            objLog.Source = String.Copy(strSource)
+            objLog.Source = strSource
             objLog.WriteEntry(strSource, DateTime.Now.ToString & vbCrLf & strMessage, EventLogEntryType.Error)
             objLog.Close()
             LogEvent = True
@@ -86,7 +86,7 @@ Public Class Logger
     ''' Failures are rethrown to the caller.
     ''' </summary>
     Private Function eMail(ByVal intLevel As Int16, ByVal strMessage As String) As Boolean
-        Dim p As String = AppDomain.CurrentDomain.BaseDirectory()
+        Dim strINIPath As String = AppDomain.CurrentDomain.BaseDirectory()
 
         Dim intEmailLevel As Int16
         Dim strEMailURL, strToAddress, strCCAddress, strSubject As String
@@ -95,9 +95,9 @@ Public Class Logger
         Dim stream As Stream, bytes() As Byte
         Dim httpReq As HttpWebRequest, httpResp As HttpWebResponse
         Try
-            p = p & "\TaldeTra.ini"
-            Dim objIni As New IniFile(p)
-            intEmailLevel = objIni.GetInteger("E-mail", "Level", "0")
+            strINIPath = strINIPath & "\TaldeTra.ini"
+            Dim objIni As New IniFile(strINIPath)
+            intEmailLevel = objIni.GetInteger("E-mail", "Level", 0)
             ' A status notice (level 0) is skipped unless the settings Level is nonzero; any other
             ' level is always sent, whatever the setting.
             If intLevel = 0 And intEmailLevel = 0 Then
@@ -137,13 +137,13 @@ Public Class Logger
             'parse stream
             httpResp = CType(httpReq.GetResponse(), HttpWebResponse)
 
-            Dim strResponce As String = New StreamReader(httpResp.GetResponseStream).ReadToEnd
+            Dim strResponse As String = New StreamReader(httpResp.GetResponseStream).ReadToEnd
             httpResp.Close()
 
             ' Only an empty or whitespace-only reply counts as success; any text the service
             ' returns is raised as an error.
-            If strResponce.Trim.Length > 0 Then
-                Throw New Exception("Error emailing " & strResponce)
+            If strResponse.Trim.Length > 0 Then
+                Throw New Exception("Error emailing " & strResponse)
             End If
 
             eMail = True
