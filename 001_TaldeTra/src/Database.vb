@@ -79,7 +79,6 @@ Public Class Database
     Dim ds As DataSet = New DataSet
     Dim doc As XmlDocument = Nothing
     Dim nlTables As XmlNodeList = Nothing
-    Dim nlColumns As XmlNodeList = Nothing
     Dim nTable As XmlNode = Nothing
     Dim nColumn As XmlNode = Nothing
     Dim strResult As New System.Text.StringBuilder()
@@ -143,7 +142,6 @@ Public Class Database
       '       Concatenate column value to build full query record.
       lngTable = 1
       For Each nTable In nlTables
-        nlColumns = nTable.ChildNodes
         lngColumn = 1
         For Each objColumn As DataColumn In ds.Tables(0).Columns
           nColumn = nTable(XmlConvert.EncodeLocalName(objColumn.ColumnName))
@@ -178,7 +176,6 @@ Public Class Database
       strResult = Nothing
       doc = Nothing
       nColumn = Nothing
-      nlColumns = Nothing
       nTable = Nothing
       nlTables = Nothing
       cmd = Nothing

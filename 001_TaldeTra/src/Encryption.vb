@@ -45,8 +45,8 @@ Public Class Encryption
     Dim objProtector As New DataProtection.DataProtector(DataProtection.DataProtector.Store.USE_MACHINE_STORE)
 
     Try
-      Dim strUnprotectedData As Byte() = System.Text.Encoding.UTF8.GetBytes(strValue)
-      Return Convert.ToBase64String(objProtector.Encrypt(strUnprotectedData, Nothing))
+      Dim UnprotectedData As Byte() = System.Text.Encoding.UTF8.GetBytes(strValue)
+      Return Convert.ToBase64String(objProtector.Encrypt(UnprotectedData, Nothing))
     Catch ex As Exception
       Throw
     End Try

@@ -160,19 +160,19 @@ Partial Public Class SyncLookuplist
 
             'if the interval is not construed yet then sleep until the start time of the next day - shouldnt happen
             If objIniFile.Interval = 0 Then
-                SleepDuration = CType(DateDiff(DateInterval.Minute, dtCurrentTime, dtStartTime.AddDays(1)), Long)
+                SleepDuration = DateDiff(DateInterval.Minute, dtCurrentTime, dtStartTime.AddDays(1))
             Else
                 'start checking the timings after interval secs
                 dtCurrentTime = dtCurrentTime.AddMinutes(objIniFile.Interval)
                 If dtCurrentTime >= dtStartTime And dtCurrentTime <= dtEndTime Then
                     'still inside start and end times
-                    SleepDuration = CType(objIniFile.Interval, Long)
+                    SleepDuration = objIniFile.Interval
                 ElseIf dtCurrentTime < dtEndTime Then
                     'within the end date and start date and time
-                    SleepDuration = CType(DateDiff(DateInterval.Minute, dtCurrentTime, dtStartTime), Long) + CType(objIniFile.Interval, Long) + 1
+                    SleepDuration = DateDiff(DateInterval.Minute, dtCurrentTime, dtStartTime) + objIniFile.Interval + 1
                 Else
                     'change of day, sleep time is until the next day and 1 minute for interval
-                    SleepDuration = CType(DateDiff(DateInterval.Minute, dtCurrentTime, DateAdd(DateInterval.Day, 1, dtStartTime)), Long) + CType(objIniFile.Interval, Long) + 1
+                    SleepDuration = DateDiff(DateInterval.Minute, dtCurrentTime, DateAdd(DateInterval.Day, 1, dtStartTime)) + objIniFile.Interval + 1
                 End If
 
             End If
@@ -271,10 +271,9 @@ Partial Public Class SyncLookuplist
                     objResponse = objPost.GetResponse
                     Dim objReader As New StreamReader(objResponse.GetResponseStream)
 
-                    'q is the responsxe string
-                    Dim q As String = objReader.ReadToEnd
+                    Dim strResponse As String = objReader.ReadToEnd
                     objResponse.Close()
-                    ProcessAcknowledgement(objList, q, objIniFile.EmailLevel)
+                    ProcessAcknowledgement(objList, strResponse, objIniFile.EmailLevel)
                 Catch ex As Exception
                     strError = String.Format("Error sending list xml. {0}", ex.ToString)
                     m_objLogger.LogStatus("("c & 301 & ") " & strError, True, False)
@@ -328,13 +327,13 @@ Partial Public Class SyncLookuplist
             FileClose(iFileNum)
 
             ' utf-8 encoding
-            Dim asciiArray As Byte() = Encoding.UTF8.GetBytes(strList)
+            Dim utf8Array As Byte() = Encoding.UTF8.GetBytes(strList)
 
             'base64 string
-            Dim myBase64String As String = Convert.ToBase64String(asciiArray)
+            Dim myBase64String As String = Convert.ToBase64String(utf8Array)
 
-            'binary value for later processing
-            Dim binaryValue As XNamespace = "urn:schemas-microsoft-com:datatypes"
+            'datatypes namespace of the dt attribute
+            Dim dataTypesNamespace As XNamespace = "urn:schemas-microsoft-com:datatypes"
 
             ' list XML
 
@@ -347,7 +346,7 @@ Partial Public Class SyncLookuplist
                 listXML = _
                 New XElement("list", myBase64String)
             End If
-            listXML.SetAttributeValue(binaryValue + "dt", "bin.base64")
+            listXML.SetAttributeValue(dataTypesNamespace + "dt", "bin.base64")
 
             Dim docX As XElement = _
             New XElement("lookup_list", _
@@ -400,7 +399,6 @@ Partial Public Class SyncLookuplist
 
     End Function
     Private Function ProcessAcknowledgement(ByRef objList As MELBETIXList, ByVal strXML As String, ByVal strEmailLevel As String) As Boolean
-        Dim sbUpdate As New StringBuilder
         Dim xmlDoc As New XmlDocument
         Dim xmlNode As XmlNode, xmlLookupList As XmlNode
         Dim lngResult As Long
@@ -453,7 +451,6 @@ Partial Public Class SyncLookuplist
             m_objLogger.LogStatus("("c & 199 & ") " & ex.ToString, True, False)
             Throw New Exception("Error in ProcessAcknowledgement" & ex.ToString)
         Finally
-            sbUpdate = Nothing
             xmlDoc = Nothing
             xmlLookupList = Nothing
             xmlNode = Nothing
@@ -478,7 +475,6 @@ Partial Public Class SyncLookuplist
     Public Function SyncNewURL(ByRef objIniFile As IniFile) As Boolean
         Dim xmlDoc As XmlDocument
         Try
-            Dim intX As Integer = CInt(0)
             Dim strLookupListURL As String
             Dim strEmailURL As String
             Dim strGeneralURL As String
@@ -494,14 +490,13 @@ Partial Public Class SyncLookuplist
             objResponse = objPost.GetResponse
             Dim objReader As New StreamReader(objResponse.GetResponseStream)
             Dim strXML As String
-            'q is the responsxe string
             strXML = objReader.ReadToEnd
             objResponse.Close()
             xmlDoc = New XmlDocument
             xmlDoc.LoadXml(strXML)
             If Not IsError(xmlDoc) Then
 
-                strLookupListURL = GetURL(xmlDoc, intX)
+                strLookupListURL = GetURL(xmlDoc, 0)
                 strEmailURL = GetURL(xmlDoc, 13)
                 strGeneralURL = GetURL(xmlDoc, 48)
 
