@@ -132,7 +132,7 @@ Public Class Database
             End Try
             ' The conversion works by string replacement on the DataSet's XML form rather than
             ' by reading the rows.
-            strReturnValue = ds.GetXml.ToString
+            strReturnValue = ds.GetXml
             'Get rid of Carrage Returns line Feeds
             strReturnValue = strReturnValue.Replace(Environment.NewLine, "")
 
