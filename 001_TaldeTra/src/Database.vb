@@ -75,7 +75,7 @@ Public Class Database
   Public Function Execute(ByVal strSQL As String, ByVal strDelimiter As String) As String
 
     Dim cnn As OdbcConnection = Nothing
-    Dim cmd As OdbcDataAdapter = New OdbcDataAdapter
+    Dim adptr As OdbcDataAdapter = New OdbcDataAdapter
     Dim ds As DataSet = New DataSet
     Dim doc As XmlDocument = Nothing
     Dim nlTables As XmlNodeList = Nothing
@@ -106,8 +106,8 @@ Public Class Database
 
       ' Execute SQL statement and populate dataset with results.
       Try
-        cmd.SelectCommand = New OdbcCommand(strSQL, cnn)
-        cmd.Fill(ds)
+        adptr.SelectCommand = New OdbcCommand(strSQL, cnn)
+        adptr.Fill(ds)
       Catch ex1 As OdbcException
         Throw ex1
       Catch ex2 As Exception
@@ -178,7 +178,7 @@ Public Class Database
       nColumn = Nothing
       nTable = Nothing
       nlTables = Nothing
-      cmd = Nothing
+      adptr = Nothing
       ds = Nothing
       cnn = Nothing
 
